@@ -530,7 +530,7 @@ Public Class Form1
         Else
             '時刻取得
             If Not IsNothing(dTime(i)) Then
-                txtTime(i - 1).Text = dTime(i).ToString
+                txtTime(i - 1).Text = dTime(i).ToLocalTime.ToString
             End If
         End If
     End Sub

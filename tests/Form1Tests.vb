@@ -145,7 +145,10 @@ Public Class Form1Tests
         Dim f As Form1 = Open()
         NameItems(f, "Advise")
         f.btnConnect.PerformClick()
+        Dim ReadTime As String = Box(f, 7, COL_TIME).Text
         Advise(f)
+        ' DataChange shows the same local time as Read for an unchanged item.
+        Assert.Equal(ReadTime, Box(f, 7, COL_TIME).Text)
         Box(f, 7, COL_TIME).Text = ""
         WriteDevice("Advise.D8", 9)
         Assert.True(WaitFor(Function() Box(f, 7, COL_VALUE).Text = "9" And Box(f, 7, COL_TIME).Text <> ""))
