@@ -144,6 +144,7 @@ Public Class Form1
                 Next
             End If
         Catch ex As Exception
+            FileClose(1)
             Trace.WriteLine(ex.ToString)
         End Try
 
@@ -206,7 +207,13 @@ Public Class Form1
             OPCMyServer = New OPCServerClass
 
             '②OPCサーバに接続
-            OPCMyServer.Connect(txtSvrName.Text, "")
+            Try
+                OPCMyServer.Connect(txtSvrName.Text, "")
+            Catch ex As Exception
+                MsgBox("Connecting Server is failed : " & txtSvrName.Text)
+                OPCMyServer = Nothing
+                Exit Sub
+            End Try
 
             '③OPCグループの生成
             OPCMyGroups = OPCMyServer.OPCGroups
