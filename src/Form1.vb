@@ -139,8 +139,8 @@ Public Class Form1
                 txtSvrName.Text = "Takebishi.Dxp.1"
                 txtUpdateRate.Text = "1000"
                 ' Defaults are Device1.D1 to Device1.D8.
-                For i = 1 To 8
-                    txtItemName(i - 1).Text = "Device1.D" & Format(i - 0)
+                For i = 1 To ITEMMAX
+                    txtItemName(i - 1).Text = "Device1.D" & Format(i)
                 Next
             End If
         Catch ex As Exception
@@ -173,7 +173,7 @@ Public Class Form1
             FileOpen(1, csIniPath, OpenMode.Output)
             PrintLine(1, txtSvrName.Text)
             PrintLine(1, txtUpdateRate.Text)
-            For i = 1 To 8
+            For i = 1 To ITEMMAX
                 PrintLine(1, txtItemName(i - 1).Text)
             Next
             FileClose(1)
@@ -240,7 +240,7 @@ Public Class Form1
             OPCMyItems.AddItems(ITEMMAX, sItemName, cH, HsvArr, ErrArr)
 
             '⑥アイテムのサーバーハンドルを取得
-            For i = 1 To 8
+            For i = 1 To ITEMMAX
                 ' When an item fails to register, its sH slot keeps whatever it held before and
                 ' only a message is shown.
                 If ErrArr(i) = 0 Then
