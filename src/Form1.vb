@@ -393,26 +393,26 @@ Public Class Form1
     Private Sub btnAsyncRead_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAsyncRead.Click
         ' Static, so the ID keeps counting between clicks. Reads start at 1001 and writes at 2001,
         ' which keeps the two ranges apart.
-        Static lCancelID As Integer = 1000
+        Static lTransactionID As Integer = 1000
         Dim ErrsvrC As Array
-        Dim TranctionIDC As Integer
+        Dim CancelIDC As Integer
 
-        lCancelID += 1
+        lTransactionID += 1
 
-        OPCMyGroup.AsyncRead(ITEMMAX, sH, ErrsvrC, lCancelID, TranctionIDC)
+        OPCMyGroup.AsyncRead(ITEMMAX, sH, ErrsvrC, lTransactionID, CancelIDC)
     End Sub
 #End Region
 
 #Region "AsyncWrite"
     Private Sub btnAsyncWrite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAsyncWrite.Click
-        Static lCancelID As Integer = 2000
+        Static lTransactionID As Integer = 2000
         Dim ErrsvrC As Array
-        Dim TranctionIDC As Integer
+        Dim CancelIDC As Integer
 
         Copy(Form1.COPY_DIR.DISP_TO_MEM)
 
-        lCancelID += 1
-        OPCMyGroup.AsyncWrite(ITEMMAX, sH, oVal, ErrsvrC, lCancelID, TranctionIDC)
+        lTransactionID += 1
+        OPCMyGroup.AsyncWrite(ITEMMAX, sH, oVal, ErrsvrC, lTransactionID, CancelIDC)
     End Sub
 
 #End Region
