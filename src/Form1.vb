@@ -117,7 +117,7 @@ Public Class Form1
         Try
 
             csSPFolder = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal)
-            csSPFolder &= "\\TAKEBISHI\\DeviceXPlorer OPC Server\\Sample\\"
+            csSPFolder &= "\TAKEBISHI\DeviceXPlorer OPC Server\Sample\"
             csIniPath = csSPFolder & STR_OPC_INI
 
             If System.IO.File.Exists(csIniPath) Then
